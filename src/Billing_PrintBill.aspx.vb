@@ -60,6 +60,8 @@ Partial Public Class Billing_PrintBill
                     PrintBill(Request.Item("Bill_SLNO"), False)  ' Print Bill Details
                     hfbmcslno.Value = Request.Item("Bill_SLNO")
 
+                ElseIf Type = "BL_SettledPrintBill" Then
+                    SettledPrintBill(Request.Item("Bill_SLNO"))
                 ElseIf Type = "BL_PettyCash" Then
                     PrintPettyCash(Request.Item("pccSlno"))
                 ElseIf Type = "INVESTIGATIONORDERS" Then

@@ -1,8 +1,8 @@
 Imports System.Web
 Imports System.Web.UI
-Imports Cylaza.Sysatro.CAS.Domain
+Imports Cylaza.Mediware.CAS.Domain
 Imports System.IO
-Imports Cylaza.Sysatro.PdfGenerator
+Imports Cylaza.Mediware.PdfGenerator
 
 
 Partial Class Billing_PrintBill
@@ -13,7 +13,7 @@ Partial Class Billing_PrintBill
         Dim dtRefundBalncItem As New DataTable
         Dim dtout, dtcount, dtCurrency As DataTable
         Dim htmldata As String = ""
-        Dim _blBill As New Cylaza.Sysatro.CAS.Domain.BillingBLL
+        Dim _blBill As New Cylaza.Mediware.CAS.Domain.BillingBLL
         dtout = New DataTable
         dtcount = New DataTable
 
@@ -50,7 +50,7 @@ Partial Class Billing_PrintBill
         outflag = False
         prblesta = ""
 
-        _regN = New Cylaza.Sysatro.CAS.Domain.RegistrationBLL
+        _regN = New Cylaza.Mediware.CAS.Domain.RegistrationBLL
 
         Dim Tprint As PrintTableList
         Tprint = New PrintTableList

@@ -1,5 +1,5 @@
-Imports Cylaza.Sysatro.CAS.Core
-Imports Cylaza.Sysatro.CAS.Domain
+Imports Cylaza.Mediware.CAS.Core
+Imports Cylaza.Mediware.CAS.Domain
 Imports System.Web
 Imports System.Web.UI
 Imports System.Web.UI.WebControls

@@ -8,7 +8,7 @@ Imports System.Data.SqlClient
 Imports System
 Imports System.Text.RegularExpressions
 Imports System.Drawing
-Imports Cylaza.Sysatro.PdfGenerator
+Imports Cylaza.Mediware.PdfGenerator
 
 Partial Class Billing_PrintBill
     Inherits System.Web.UI.Page

@@ -470,7 +470,7 @@ Partial Class Billing_PrintBill
                 ' read the same value.
                 iPrintCount = objBillingBLL.GetPrintCount(strBillCslNo)
                 iPrintCount += 1
-                objBillingBLL.UpdateBillForPrint(strBillCslNo, iPrintCount + 1)
+                objBillingBLL.UpdateBillForPrint(strBillCslNo, iPrintCount)
             End If
 
         Catch ex As Exception
@@ -550,8 +550,8 @@ Partial Class Billing_PrintBill
                 Next
                 sb.AppendLine("        </tbody></table>")
                 strHTML = strHTML.Replace("[item List]", sb.ToString())
-                ' The total is the first row's totamt, not a sum of the item lines.
-                strHTML = strHTML.Replace("[Total]", FormatNumber(IIf(Convert.ToDouble(dtinfo.Rows(0).Item("totamt").ToString()) <> 0, dtinfo.Rows(0).Item("totamt").ToString(), 0), Convert.ToInt32(decimalCount)))
+                ' The total is the sum of the item lines' totamt.
+                strHTML = strHTML.Replace("[Total]", FormatNumber(IIf(Convert.ToDouble(dtinfo.Compute("SUM(totamt)", "").ToString()) <> 0, dtinfo.Compute("SUM(totamt)", "").ToString(), 0), Convert.ToInt32(decimalCount)))
                 ' Today's date is converted to text in the current culture's default format,
                 ' unlike [date] above.
                 strHTML = strHTML.Replace("[PrintDate]", System.DateTime.Today)
@@ -559,9 +559,9 @@ Partial Class Billing_PrintBill
                 ' The error is only logged.
                 strHTML = strHTML.Replace("[user]", Server.HtmlEncode(Session.Item("UserName").ToString()))
                 strHTML = strHTML.Replace("[counter]", Server.HtmlEncode(dtinfo.Rows(0).Item("Bcc_desc").ToString()))
-                ' Amount in words is built from the same first-row totamt as [Total]. The result
+                ' Amount in words is built from the same total as [Total]. The result
                 ' is inserted without HTML encoding.
-                Dim strRupee As String = NumberToWords(IIf(Convert.ToDecimal(dtinfo.Rows(0).Item("totamt").ToString()) <> 0, Convert.ToDecimal(dtinfo.Rows(0).Item("totamt").ToString()), 0))
+                Dim strRupee As String = NumberToWords(IIf(Convert.ToDecimal(dtinfo.Compute("SUM(totamt)", "").ToString()) <> 0, Convert.ToDecimal(dtinfo.Compute("SUM(totamt)", "").ToString()), 0))
                 strHTML = strHTML.Replace("[rupees]", strRupee.ToString())
                 strHTML = strHTML.Replace("[Type]", Server.HtmlEncode(strPaymentType))
                 ' The finished voucher replaces the whole content of PrintAreaDiv.

@@ -1,0 +1,11 @@
+Namespace Cylaza.Mediware.CAS.Domain
+
+    Public Class DoctorDto
+        Public Property DoCode As String
+        Public Property DocName As String
+        Public Property DocQualification As String
+        Public Property Speciality As String
+        Public Property DepartmentName As String
+    End Class
+
+End Namespace

@@ -1,0 +1,7 @@
+Namespace Cylaza.Mediware.CAS.Domain
+
+    ''' <summary>Created by the investigation-orders print, which calls nothing on it.</summary>
+    Public Class OpConsultDto
+    End Class
+
+End Namespace
