@@ -95,12 +95,13 @@ Public Class JobTests
 
     ''' <summary>Posts the page back through btPrint, as its head script does, with hfbmcslno set.</summary>
     Friend Shared Function PostBackPrint(ByVal site As Site, ByVal client As HttpClient, ByVal query As String, ByVal billSlno As String) As HttpResponseMessage
-        Dim html As String = site.Page(client, query).Content.ReadAsStringAsync().Result
+        Dim page As HttpResponseMessage = site.Page(client, query)
+        Dim html As String = page.Content.ReadAsStringAsync().Result
         Dim form As New Dictionary(Of String, String) From {{"__EVENTTARGET", "btPrint"}, {"__EVENTARGUMENT", ""}, {"hfbmcslno", billSlno}}
         For Each name As String In {"__VIEWSTATE", "__EVENTVALIDATION"}
             form(name) = Text.RegularExpressions.Regex.Match(html, "id=""" & name & """ value=""([^""]*)""").Groups(1).Value
         Next
-        Return client.PostAsync(New Uri(site.Page(client, query).RequestMessage.RequestUri, "?" & query & "&Printed=Y"), New FormUrlEncodedContent(form)).Result
+        Return client.PostAsync(New Uri(page.RequestMessage.RequestUri, "?" & query & "&Printed=Y"), New FormUrlEncodedContent(form)).Result
     End Function
 
     <Fact>
