@@ -69,7 +69,7 @@ Partial Public Class Billing_PrintBill
                     _genFun.ConvertToDate(Request.Item("OrderDate"), orderDate, "dd/MM/yyyy")
                     LoadInvestigationDetails(Request.Item("PT_NO"), Request.Item("mhCode"), orderDate, Request.Item("type"), Request.Item("ConsltDr"))
                 ElseIf Type = "BL_PrintBillAPI" Then
-                    If _genFun.GetHMACSHA256(Request.Item("Bill_SLNO").ToString() + Request.Item("oucode").ToString(), "ElAPISession", True) = Request.Item("Session").ToString() Then
+                    If _genFun.GetHMACSHA256(Request.Item("Bill_SLNO").ToString() + Request.Item("oucode").ToString(), "ElAPISession", True) = Request.Item("Session").ToString() AndAlso New BillingBLL().GetBillHospital(Request.Item("Bill_SLNO")) = Request.Item("HoCode") Then
                         Dim _portalBll As New PortalUserBLL
                         Dim _dt As DataTable
                         _dt = _portalBll.GetPortalSettings(Request.Item("HoCode"))
@@ -97,7 +97,7 @@ Partial Public Class Billing_PrintBill
                     End If
                     hfbmcslno.Value = Request.Item("Bill_SLNO")
                 ElseIf Type = "OP_PrintRefundDetlAPI" Then
-                    If _genFun.GetHMACSHA256(Request.Item("bmcslno").ToString() + Request.Item("rfcslno").ToString(), "ElAPISession", True) = Request.Item("Session").ToString() Then
+                    If _genFun.GetHMACSHA256(Request.Item("bmcslno").ToString() + Request.Item("rfcslno").ToString(), "ElAPISession", True) = Request.Item("Session").ToString() AndAlso New BillingBLL().GetBillHospital(Request.Item("bmcslno")) = Request.Item("HoCode") Then
                         Dim _portalBll As New PortalUserBLL
                         Dim _dt As DataTable
                         _dt = _portalBll.GetPortalSettings(Request.Item("HoCode"))

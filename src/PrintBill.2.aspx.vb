@@ -357,7 +357,7 @@ Partial Class Billing_PrintBill
 
                 ' Non-insured amount = refund − (co-payment + deductible). For example, 1000 −
                 ' (100 + 50) = 850. It is printed only for credit bills ("R").
-                Dim nonInsuredAmount As Double = Convert.ToDouble(dtbillR.Rows(0)("REFUNDAMT")) - (Convert.ToDouble(dtbillR.Rows(0)("RPN_TOTCOPAYMENT")) + Convert.ToDouble(dtbillR.Rows(0)("BMN_TOTDEDUCT")))
+                Dim nonInsuredAmount As Double = Convert.ToDouble(dtbillR.Rows(0)("REFUNDAMT")) - (If(IsDBNull(dtbillR.Rows(0)("RPN_TOTCOPAYMENT")), 0, Convert.ToDouble(dtbillR.Rows(0)("RPN_TOTCOPAYMENT"))) + If(IsDBNull(dtbillR.Rows(0)("BMN_TOTDEDUCT")), 0, Convert.ToDouble(dtbillR.Rows(0)("BMN_TOTDEDUCT"))))
                 htmldata = htmldata.Replace("[UserName]", Session("UserName").ToString())
                 htmldata = htmldata.Replace("[User]", dtbillR.Rows(0)("Usc_Name").ToString())
                 htmldata = htmldata.Replace("[RefundNo]", dtbillR.Rows(0)("BM_NO").ToString())
@@ -395,8 +395,8 @@ Partial Class Billing_PrintBill
                 Dim Outletid, CountID As String
                 Outletid = ""
                 CountID = ""
-                ' The outlet name comes from the session outlet code when one is set. Otherwise it
-                ' comes from the bill row. The Select expects a matching outlet row.
+                ' The outlet name comes from the session outlet code when one is set and found.
+                ' Otherwise it comes from the bill row, and so does the counter.
                 dtout = _blBill.GetOutlets(Session("HoCode"))
                 If dtout.Rows.Count > 0 Then
                     Dim dfr() As DataRow
@@ -404,7 +404,7 @@ Partial Class Billing_PrintBill
                         dfr = dtout.Select("[OU_CODE] ='" & Session("OutletCode") & "'")
                         ' The outlet uses the first column of the matched row. The counter uses
                         ' the second.
-                        Outletid = dfr(0)(0).ToString()
+                        Outletid = If(dfr.Length > 0, dfr(0)(0).ToString(), dtRefundBalncItem.Rows(0)("OUC_DESC").ToString())
                     Else
                         Outletid = dtRefundBalncItem.Rows(0)("OUC_DESC").ToString()
                     End If
@@ -416,7 +416,7 @@ Partial Class Billing_PrintBill
                     ' lookup, but it matches on CounterCode.
                     If Len(Session("OutletCode")) > 0 Then
                         dfr = dtcount.Select("[CN_CODE] ='" & Session("CounterCode") & "'")
-                        CountID = dfr(0)(1).ToString()
+                        CountID = If(dfr.Length > 0, dfr(0)(1).ToString(), dtRefundBalncItem.Rows(0)("CNC_DESC").ToString())
 
                     Else
                         CountID = dtRefundBalncItem.Rows(0)("CNC_DESC").ToString()
@@ -508,7 +508,7 @@ Partial Class Billing_PrintBill
 
                 Dim objPdfGen As New PDFGenerator()
                 objPdfGen.SourceHtmlString = htmldata
-                Dim pdfFileName As String = "res_" & DateTime.Now.ToString("dd_mm_yy_hh_mm_ss") & ".pdf"
+                Dim pdfFileName As String = "res_" & DateTime.Now.ToString("dd_MM_yy_hh_mm_ss") & ".pdf"
                 ' The inline disposition asks the browser to show the PDF rather than save it.
                 Response.ContentType = "application/pdf"
                 Response.AddHeader("content-disposition", "inline;filename=" & pdfFileName)

@@ -88,16 +88,18 @@ Partial Public Class Billing_PrintBill
                     docCrt.Add("DoCode", "=", dt.Rows(0)("DO_CODE").ToString, "")
                     ' ElementAtOrDefault returns Nothing when no doctor matches the code.
                     objDocDto = docBll.Retrieve(docCrt).ElementAtOrDefault(0)
-                    If Not IsDBNull(objDocDto) Then
+                    If Not IsNothing(objDocDto) Then
                         ConsultationOrdersHTML = ConsultationOrdersHTML.Replace("[DoctorName]", Server.HtmlEncode(objDocDto.DocName.ToString))
                         ConsultationOrdersHTML = ConsultationOrdersHTML.Replace("[DocQualification]", Server.HtmlEncode(objDocDto.DocQualification.ToString))
                         ConsultationOrdersHTML = ConsultationOrdersHTML.Replace("[Speciality]", Server.HtmlEncode(objDocDto.Speciality.ToString))
                         ConsultationOrdersHTML = ConsultationOrdersHTML.Replace("[DoCode]", Server.HtmlEncode(CStr(objDocDto.DoCode)))
                         ConsultationOrdersHTML = ConsultationOrdersHTML.Replace("[Department]", Server.HtmlEncode(objDocDto.DepartmentName.ToString))
                     Else
-                        ConsultationOrdersHTML = ConsultationOrdersHTML.Replace("[DoctorName]", Server.HtmlEncode(CStr(dt.Rows(0)("doc_name"))))
+                        ConsultationOrdersHTML = ConsultationOrdersHTML.Replace("[DoctorName]", Server.HtmlEncode(dt.Rows(0)("doc_name").ToString()))
                         ConsultationOrdersHTML = ConsultationOrdersHTML.Replace("[DoCode]", Server.HtmlEncode(CStr(dt.Rows(0)("DO_CODE"))))
-                        ConsultationOrdersHTML = ConsultationOrdersHTML.Replace("[Department]", Server.HtmlEncode(objDocDto.DepartmentName.ToString))
+                        ConsultationOrdersHTML = ConsultationOrdersHTML.Replace("[Department]", "")
+                        ConsultationOrdersHTML = ConsultationOrdersHTML.Replace("[DocQualification]", "")
+                        ConsultationOrdersHTML = ConsultationOrdersHTML.Replace("[Speciality]", "")
                     End If
                     Dim tw As IO.StringWriter = New IO.StringWriter()
                     Dim th As HtmlTextWriter = New HtmlTextWriter(tw)

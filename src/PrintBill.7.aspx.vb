@@ -255,7 +255,7 @@ Namespace ASP
             ' text.
             __w.Write(Session("HoCode"))
             __w.Write(".toString()'.length > 0) {" & vbCrLf & "                        var HCode = '")
-            __w.Write(Session("HoCode").ToString())
+            __w.Write(Session("HoCode") & "")
             Me.WriteUTF8ResourceString(__w, 6809, 3121, True)
             __w.Write(HttpUtility.JavaScriptStringEncode(Request("DirectPrint")))
             __w.Write("' == ""Y"" && '")

@@ -1088,12 +1088,12 @@ Partial Class Billing_PrintBill
                                 stritems.AppendLine("<td style='" & pfField.FooterStyle & PrintTable.FooterDefaultCellStyle & "'>" & FormatNumber((Val(TotNetAmt) + Val(TotalTax)), decimalCount, , , TriState.False) & "</td>")
 
                             Case "CGSTAmt"
-                                ' The CGST and SGST footer cells always show 0. The split totals
-                                ' go to [cgsttot] and [sgsttot] instead.
-                                stritems.AppendLine("<td style='" & pfField.FooterStyle & PrintTable.FooterDefaultCellStyle & "'>" & FormatNumber(0, decimalCount, , , TriState.False) & "</td>")
+                                ' The CGST and SGST footer cells show the same split totals as
+                                ' [cgsttot] and [sgsttot].
+                                stritems.AppendLine("<td style='" & pfField.FooterStyle & PrintTable.FooterDefaultCellStyle & "'>" & FormatNumber(totcgst, decimalCount, , , TriState.False) & "</td>")
 
                             Case "SGSTAmt"
-                                stritems.AppendLine("<td style='" & pfField.FooterStyle & PrintTable.FooterDefaultCellStyle & "'>" & FormatNumber(0, decimalCount, , , TriState.False) & "</td>")
+                                stritems.AppendLine("<td style='" & pfField.FooterStyle & PrintTable.FooterDefaultCellStyle & "'>" & FormatNumber(totsgst, decimalCount, , , TriState.False) & "</td>")
 
                             Case Else
                                 stritems.AppendLine("<td style='" & pfField.FooterStyle & PrintTable.FooterDefaultCellStyle & "'></td>")

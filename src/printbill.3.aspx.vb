@@ -145,12 +145,12 @@ Partial Class Billing_PrintBill
                         ' gives twentiesWord(2) & onesWord(7).
                         objString.Append(twentiesWord(tensDigit - 2) + onesWord(onesDigit))
                     End If
-                    'special Condition to put the thousand,lakes and crore according to the value
-                    If index <> 0 Then
-                        ' Group index 1, 2 and 3 map to specialWord 0, 1 and 2: Thousand, Lakh and
-                        ' Crore.
-                        objString.Append(specialWord(index - 1))
-                    End If
+                End If
+                'special Condition to put the thousand,lakes and crore according to the value
+                If index <> 0 Then
+                    ' Group index 1, 2 and 3 map to specialWord 0, 1 and 2: Thousand, Lakh and
+                    ' Crore.
+                    objString.Append(specialWord(index - 1))
                 End If
             End If
             index -= 1

@@ -26,7 +26,8 @@ Public Class JobTests
         Assert.Contains("City Care Hospital", text)
         Assert.Contains("Mr. John Mathew", text)
         Assert.Contains("Health Checkup Package", text)
-        Assert.Contains("1 Consultation 3.00 200.00 600.00 GST 5% 30.00 630.00", text)
+        Assert.Contains("1 Consultation 3.00 200.00 600.00 GST 5% 30.00 630.00 15.00 15.00", text)
+        Assert.Contains("Total 1900.00 30.00 1930.00 15.00 15.00", text)
         Assert.Contains("Payable Amount 1,930.00", text)
         Assert.Contains("Rupees One Thousand Nine Hundred and Thirty", text)
         NoPlaceholderLeft(text)
@@ -48,6 +49,8 @@ Public Class JobTests
         Assert.Contains("1 Consultation 2.00 200.00 400.00 0.00 400.00 GST 5% 20.00 420.00", text)
         Assert.Contains("Refund in words: Rupees Four Hundred and Twenty", text)
         NoPlaceholderLeft(text)
+        Dim atUnknownCounter As String = Site.PdfText(_site.Page(_site.SignedIn(counterCode:="CN9"), "ReqType=OP_PrintRefundDetl&bmcslno=1&rfcslno=1"))
+        Assert.Contains("Outlet: Main Pharmacy Counter: Counter One", atUnknownCounter)
     End Sub
 
     <Fact>
@@ -58,6 +61,9 @@ Public Class JobTests
         Assert.Contains("Total 200.00", area)
         Assert.Contains("Rupees Two Hundred", area)
         NoPlaceholderLeft(area)
+        Dim large As String = Site.PrintArea(_site.Page(_site.SignedIn(), "ReqType=BL_PettyCash&pccSlno=2"))
+        Assert.Contains("Total 12,345,678.90", large)
+        Assert.Contains("Rupees One Crore Twenty Three Lakh Fourty Five Thousand Six Hundred and Seventy Eight and Ninety Paise Only", large)
     End Sub
 
     <Fact>
@@ -68,6 +74,10 @@ Public Class JobTests
         Assert.Contains("1 Blood Test 1 Fasting", area)
         Assert.Contains("2 X-Ray Chest (Requested for 2026-12-05)", area)
         NoPlaceholderLeft(area)
+        Dim noDoctorRecord As String = Site.PrintArea(_site.Page(_site.SignedIn(), "ReqType=INVESTIGATIONORDERS&PT_NO=P1001&mhCode=HO1&OrderDate=03/12/2026&type=All&ConsltDr=D9"))
+        Assert.Contains("Doctor: (D9)", noDoctorRecord)
+        Assert.Contains("1 Ecg 1", noDoctorRecord)
+        NoPlaceholderLeft(noDoctorRecord)
     End Sub
 
     Private Function Hmac(ByVal message As String) As String
@@ -79,18 +89,20 @@ Public Class JobTests
     End Function
 
     <Fact>
-    Public Sub BillApiPrintsAsThePortalUserAndRefusesAWrongHmac()
+    Public Sub BillApiPrintsAsThePortalUserAndRefusesAWrongHmacOrHospital()
         Dim text As String = Site.PdfText(_site.Page(_site.NewClient(), "ReqType=BL_PrintBillAPI&Bill_SLNO=1&oucode=OU1&HoCode=HO1&Session=" & Hmac("1OU1")))
         Assert.Contains("Printed by: Portal Desk", text)
-        Dim refused As String = _site.Page(_site.SignedIn(), "ReqType=BL_PrintBillAPI&Bill_SLNO=1&oucode=OU1&HoCode=HO1&Session=" & Hmac("1OU2")).Content.ReadAsStringAsync().Result
-        Assert.StartsWith("Authentication failed", refused)
+        For Each query As String In {"Bill_SLNO=1&oucode=OU1&HoCode=HO1&Session=" & Hmac("1OU2"), "Bill_SLNO=1&oucode=OU1&HoCode=HO2&Session=" & Hmac("1OU1")}
+            Assert.StartsWith("Authentication failed", _site.Page(_site.NewClient(), "ReqType=BL_PrintBillAPI&" & query).Content.ReadAsStringAsync().Result)
+        Next
     End Sub
 
     <Fact>
-    Public Sub RefundApiPrintsTheRefund()
+    Public Sub RefundApiPrintsTheRefundOnlyForItsHospital()
         Dim text As String = Site.PdfText(_site.Page(_site.NewClient(), "ReqType=OP_PrintRefundDetlAPI&bmcslno=1&rfcslno=1&HoCode=HO1&Session=" & Hmac("11")))
         Assert.Contains("Refund No: RF/0001", text)
         Assert.Contains("Printed by: Portal Desk", text)
+        Assert.StartsWith("Authentication failed", _site.Page(_site.NewClient(), "ReqType=OP_PrintRefundDetlAPI&bmcslno=1&rfcslno=1&HoCode=HO2&Session=" & Hmac("11")).Content.ReadAsStringAsync().Result)
     End Sub
 
     ''' <summary>Posts the page back through btPrint, as its head script does, with hfbmcslno set.</summary>

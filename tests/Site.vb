@@ -56,10 +56,10 @@ Public Class Site
         Return New HttpClient(New HttpClientHandler With {.CookieContainer = New CookieContainer()}) With {.Timeout = TimeSpan.FromSeconds(60)}
     End Function
 
-    ''' <summary>A client whose session the sign-in stand-in has filled for user U1 (or another).</summary>
-    Public Function SignedIn(Optional ByVal userCode As String = "U1") As HttpClient
+    ''' <summary>A client whose session the sign-in stand-in has filled for user U1 at counter CN1 (or others).</summary>
+    Public Function SignedIn(Optional ByVal userCode As String = "U1", Optional ByVal counterCode As String = "CN1") As HttpClient
         Dim client As HttpClient = NewClient()
-        client.GetAsync(_base & "SignIn.axd?HoCode=HO1&UserCode=" & userCode & "&UserName=Anita%20Admin&OutletCode=OU1&CounterCode=CN1").Result.EnsureSuccessStatusCode()
+        client.GetAsync(_base & "SignIn.axd?HoCode=HO1&UserCode=" & userCode & "&UserName=Anita%20Admin&OutletCode=OU1&CounterCode=" & counterCode).Result.EnsureSuccessStatusCode()
         Return client
     End Function
 

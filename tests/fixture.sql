@@ -1,11 +1,12 @@
 -- Test data: a registered patient's package bill with two more lines (one partly refunded), a walk-in
--- OP-credit bill, a discounted cash bill with a refund, a petty-cash voucher of two items and two investigation orders on one date.
+-- OP-credit bill, a discounted cash bill with a refund, petty-cash vouchers of two items and of one large one,
+-- two investigation orders on one date and one from a doctor with no record; a second hospital has a portal user too.
 INSERT INTO HOSPITAL VALUES ('City Care Hospital', '12 Park Road, Kochi', '0484 222333', 2);
 INSERT INTO MULTIHOSPITAL VALUES ('HO1', 'Y', 'GSTIN-HOSP-001');
 INSERT INTO CURRENCY VALUES ('Rupees', 'Paise');
 INSERT INTO USERS VALUES ('U1', 'Anita Admin'), ('U2', 'Portal Desk'), ('U3', 'Ravi Clerk');
 INSERT INTO USERMENU VALUES ('HO1', 'U3', 'BL', 'S', 'ALLOW_ORIGINAL_BILL_PRINT');
-INSERT INTO PORTALSETTINGS VALUES ('HO1', 'U2');
+INSERT INTO PORTALSETTINGS VALUES ('HO1', 'U2'), ('HO2', 'U3');
 INSERT INTO OUTLET VALUES ('OU1', 'HO1', 'Main Pharmacy');
 INSERT INTO COUNTER VALUES ('CN1', 'HO1', 'Counter One');
 INSERT INTO SALUTATION VALUES ('S1', 'Mr.'), ('S2', 'Mrs.');
@@ -52,6 +53,9 @@ VALUES (2, 'RF/0002', '2026-12-02 10:00:00', 3, 1, 'U1', 1, 180, 20, 180);
 
 INSERT INTO PETTYCASH VALUES (1, 'PC/0001', '2026-12-03 09:00:00', 'Payment', NULL, 'CN1');
 INSERT INTO PETTYCASHDETAIL VALUES (1, 1, 'Courier charges', 150), (1, 2, 'Stationery', 50);
+INSERT INTO PETTYCASH VALUES (2, 'PC/0002', '2026-12-04 09:00:00', 'Payment', NULL, 'CN1');
+INSERT INTO PETTYCASHDETAIL VALUES (2, 1, 'Roof repair', 12345678.9);
 
 INSERT INTO INVESTIGATIONORDER VALUES (1, 'INV/01', 'P1001', 'D1', '2026-12-01', NULL, 'PR1', 1, 'Fasting'),
-    (2, 'INV/01', 'P1001', 'D1', '2026-12-01', '2026-12-05', 'PR2', 1, NULL);
+    (2, 'INV/01', 'P1001', 'D1', '2026-12-01', '2026-12-05', 'PR2', 1, NULL),
+    (3, 'INV/02', 'P1001', 'D9', '2026-12-03', NULL, 'PR4', 1, NULL);

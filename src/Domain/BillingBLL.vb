@@ -57,6 +57,12 @@ Namespace Cylaza.Mediware.CAS.Domain
             Return If(dt.Rows.Count > 0, CInt(dt.Rows(0)(0)), 0)
         End Function
 
+        ''' <summary>The hospital a bill belongs to; "" for an unknown bill.</summary>
+        Public Function GetBillHospital(ByVal slno As String) As String
+            Dim dt As DataTable = DataAccess.Query("SELECT MH_CODE FROM BILLMASTER WHERE BM_SLNO = @p0", slno)
+            Return If(dt.Rows.Count > 0, dt.Rows(0)(0).ToString(), "")
+        End Function
+
         Public Sub UpdateBillForPrint(ByVal slno As String, ByVal count As Integer)
             DataAccess.Execute("UPDATE BILLMASTER SET BMN_PRINTCOUNT = @p1 WHERE BM_SLNO = @p0", slno, count)
         End Sub
