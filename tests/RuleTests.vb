@@ -99,7 +99,7 @@ Public Class RuleTests
 
     <Fact>
     Public Sub PageResourceSlicesRunEndToEnd()
-        Dim code As String = File.ReadAllText(Path.Combine(_site.Root, "src", "PrintBill.7.aspx.vb"))
+        Dim code As String = File.ReadAllText(Path.Combine(_site.Root, "src", "PrintBill.GenderAndPageClass.aspx.vb"))
         Dim resource As Byte() = File.ReadAllBytes(Path.Combine(_site.Root, "src", "PrintBill.aspx.txt"))
         Dim expected As Integer = 0
         For Each slice As Match In Regex.Matches(code, "(?:WriteUTF8ResourceString\(__w, |CreateResourceBasedLiteralControl\()(\d+), (\d+)")
