@@ -20,7 +20,7 @@ Partial Class Billing_PrintBill
         Dim twentiesWord(7) As String
         Dim specialWord(2) As String
         Dim strNumber As String
-        Dim thouWords As String
+        Dim decWords As String
         Dim dtCurrancy As DataTable
         Dim strDecPart As String
         ' Initializing the variables
@@ -170,10 +170,10 @@ Partial Class Billing_PrintBill
         If strDecPart.Trim.Length > 0 Then
             ' The leading currency name is stripped from the recursive result so it appears only
             ' once. Trimming first makes the removed length line up with the start of the text.
-            thouWords = strDecPart.Trim.ToString.Remove(0, dtCurrancy.Rows(0).Item("CURRANCY").ToString.Length)
+            decWords = strDecPart.Trim.ToString.Remove(0, dtCurrancy.Rows(0).Item("CURRANCY").ToString.Length)
             ' "Only" is appended only when there is a coin part. The whole-only branch below ends
             ' without it.
-            strNumber = dtCurrancy.Rows(0).Item("CURRANCY") & " " & objString.ToString() & "  " & " and " & thouWords & " " & dtCurrancy.Rows(0).Item("COINNOTATION") & " Only"
+            strNumber = dtCurrancy.Rows(0).Item("CURRANCY") & " " & objString.ToString() & "  " & " and " & decWords & " " & dtCurrancy.Rows(0).Item("COINNOTATION") & " Only"
         Else
             strNumber = dtCurrancy.Rows(0).Item("CURRANCY") & " " & objString.ToString()
         End If

@@ -17,8 +17,7 @@ Partial Class Billing_PrintBill
         dtout = New DataTable
         dtcount = New DataTable
 
-        Dim rpc As Int32 = 0
-        Dim _csv As New BillingBLL
+        Dim slno As Int32 = 0
         Dim dtPaidAmount As New DataTable
 
         Dim _regN As RegistrationBLL
@@ -36,13 +35,13 @@ Partial Class Billing_PrintBill
         toatlComp = 0
         Dim CurCode, CoinNotation As String
 
-        Dim AmtRem, CessRefund As Double
-        AmtRem = 0
+        Dim TaxRefund, CessRefund As Double
+        TaxRefund = 0
         CessRefund = 0
 
-        Dim SgstampastRefund, CgstampastRefund As Decimal
-        SgstampastRefund = 0
-        CgstampastRefund = 0
+        Dim SgstMastRefund, CgstMastRefund As Decimal
+        SgstMastRefund = 0
+        CgstMastRefund = 0
 
         CoinNotation = ""
         CurCode = ""
@@ -52,8 +51,8 @@ Partial Class Billing_PrintBill
 
         _regN = New Cylaza.Mediware.CAS.Domain.RegistrationBLL
 
-        Dim Tprint As PrintTableList
-        Tprint = New PrintTableList
+        Dim printTables As PrintTableList
+        printTables = New PrintTableList
         Dim printformat As New PrintTable
 
         Try
@@ -74,7 +73,7 @@ Partial Class Billing_PrintBill
 
             ' The print table layout, including the "[item List]" columns, is parsed from the
             ' decoded template before any placeholder is filled.
-            Tprint = _genFun.GetPrintTable(htmldata)
+            printTables = _genFun.GetPrintTable(htmldata)
 
 
             dtCurrency = New OPBillBLL().GetCurrencyAsDt()
@@ -85,21 +84,21 @@ Partial Class Billing_PrintBill
 
             _genFun.HospitalInformation(htmldata, "")
 
-            dtRefundBalncItem = _csv.PrintRefundBalncItem(bmcslno, rfcslno)
-            Dim tin As Boolean = False
+            dtRefundBalncItem = _blBill.PrintRefundBalncItem(bmcslno, rfcslno)
+            Dim blupper As Boolean = False
             ' This marker in the template switches names, address, doctor, department, insurance
             ' and customer text to uppercase. Without it, most values print as stored, and the
             ' customer name and remarks use proper case.
             If htmldata.Contains("<!--[Uppercase=Y]-->") Then
-                tin = True
+                blupper = True
             End If
 
-            Dim vatVatEnabled As String = oPBillBLL.GetVatEnabledFlag(HttpContext.Current.Session("HoCode").ToString())
+            Dim vatEnabled As String = oPBillBLL.GetVatEnabledFlag(HttpContext.Current.Session("HoCode").ToString())
             ' When the query returns no rows, nothing is written to the response and no PDF is
             ' produced.
             If (dtRefundBalncItem.Rows.Count > 0) Then
                 htmldata = htmldata.Replace("[Patient Id]", dtRefundBalncItem.Rows(0)("PT_NO").ToString())
-                If (tin) Then
+                If (blupper) Then
                     htmldata = htmldata.Replace("[PatientName]", StrConv(dtRefundBalncItem.Rows(0)("PTC_NAME").ToString(), VbStrConv.Uppercase))
                     If (dtRefundBalncItem.Rows(0)("BMC_LOADD1").ToString() <> "" And dtRefundBalncItem.Rows(0)("BMC_LOADD2").ToString() <> "") Then
                         htmldata = htmldata.Replace("[Address]", StrConv(dtRefundBalncItem.Rows(0)("BMC_LOADD1").ToString + "," + dtRefundBalncItem.Rows(0)("BMC_LOADD2").ToString, VbStrConv.Uppercase))
@@ -125,7 +124,7 @@ Partial Class Billing_PrintBill
                 htmldata = htmldata.Replace("[Bill No]", dtRefundBalncItem.Rows(0)("BM_NO").ToString())
                 htmldata = htmldata.Replace("[Bill Date]", dtRefundBalncItem.Rows(0)("billdate").ToString())
                 htmldata = htmldata.Replace("[Refund user]", dtRefundBalncItem.Rows(0)("usc_name").ToString())
-                If (tin) Then
+                If (blupper) Then
                     htmldata = htmldata.Replace("[doctor]", "DR. " + StrConv(dtRefundBalncItem.Rows(0)("DOC_NAME").ToString(), VbStrConv.Uppercase))
                     htmldata = htmldata.Replace("[department]", StrConv(dtRefundBalncItem.Rows(0)("DPC_DESC").ToString(), VbStrConv.Uppercase))
                     ' A non-null customer name prints the label even when the name itself is an
@@ -167,7 +166,7 @@ Partial Class Billing_PrintBill
                     strInsdetl.AppendLine(" <td class='tdclass'>Insurance")
                     strInsdetl.AppendLine("   <span style='width:1%;font-weight:bold ;color:#000' valign='top'>:</span>")
                     If dtRefundBalncItem.Rows(0)("INC_DESC").ToString() <> "" Then
-                        If tin Then
+                        If blupper Then
                             strInsdetl.AppendLine("<span class='td3'>" & StrConv(dtRefundBalncItem.Rows(0)("INC_DESC").ToString(), VbStrConv.Uppercase) & "</span> ")
                         Else
                             strInsdetl.AppendLine("<span class='td3'>" & dtRefundBalncItem.Rows(0)("INC_DESC").ToString() & "</span> ")
@@ -190,7 +189,7 @@ Partial Class Billing_PrintBill
                     strInsdetl.AppendLine(" <td class='tdclass'>Policy Name")
                     strInsdetl.AppendLine("   <span style='width:1%;font-weight:bold ;color:#000' valign='top'>:</span>")
                     If dtRefundBalncItem.Rows(0)("poc_name").ToString() <> "" Then
-                        If tin Then
+                        If blupper Then
                             strInsdetl.AppendLine(" <span class='td2'>" & StrConv(dtRefundBalncItem.Rows(0)("poc_name").ToString(), VbStrConv.Uppercase) & "</span>")
                         Else
                             strInsdetl.AppendLine(" <span class='td2'>" & dtRefundBalncItem.Rows(0)("poc_name").ToString() & "</span>")
@@ -201,7 +200,7 @@ Partial Class Billing_PrintBill
                     End If
                     strInsdetl.AppendLine(" </td>")
 
-                    If vatVatEnabled <> "N" Then
+                    If vatEnabled <> "N" Then
                         strInsdetl.AppendLine(" <td class='tdclass'>Customer Reg. No")
                         strInsdetl.AppendLine("   <span style='width:1%;font-weight:bold ;color:#000' valign='top'>:</span>")
                         strInsdetl.AppendLine(" <span class='td2'>" + dtRefundBalncItem.Rows(0)("Cuc_Gstin").ToString() + "</span>")
@@ -226,7 +225,7 @@ Partial Class Billing_PrintBill
                 ' Header and row cells use the same Visible filter on the same field list, so
                 ' columns stay aligned. Fields with an Id not listed in the row Select Case get a
                 ' header but no cell.
-                Dim printformatitem As PrintTable = Tprint.GetPrintTable("[item List]")
+                Dim printformatitem As PrintTable = printTables.GetPrintTable("[item List]")
                 htmlReport.AppendLine("<table id='tblproList'  cellspacing='0' cellpadding='2' style='" + printformatitem.TableStyle + "'>")
                 htmlReport.AppendLine("<thead>")
                 htmlReport.AppendLine("      <tr style='" + printformatitem.HeaderRowStyle + "' >")
@@ -238,32 +237,32 @@ Partial Class Billing_PrintBill
                 htmlReport.AppendLine("      </tr>")
                 htmlReport.AppendLine("     </thead>")
                 htmlReport.AppendLine("     <tbody >")
-                Dim dtnewrefund, dtbillR As DataTable
+                Dim dtBillRows, dtRefundRows As DataTable
                 Dim dr, Drw As DataRow
                 ' Clone copies only the columns. Rows are copied in by ItemArray, so the source
                 ' table is left unchanged.
-                dtnewrefund = dtRefundBalncItem.Clone()
-                dtbillR = dtRefundBalncItem.Clone()
+                dtBillRows = dtRefundBalncItem.Clone()
+                dtRefundRows = dtRefundBalncItem.Clone()
                 For Each Drw In dtRefundBalncItem.Select("[billtype]='Bill'")
-                    dr = dtnewrefund.NewRow()
+                    dr = dtBillRows.NewRow()
                     dr.ItemArray = Drw.ItemArray
-                    dtnewrefund.Rows.Add(dr)
+                    dtBillRows.Rows.Add(dr)
                 Next
 
                 ' Only rows with billtype 'Refund' are listed and totalled on the receipt.
                 For Each Drw In dtRefundBalncItem.Select("[billtype]='Refund'")
-                    dr = dtbillR.NewRow()
+                    dr = dtRefundRows.NewRow()
                     dr.ItemArray = Drw.ItemArray
-                    dtbillR.Rows.Add(dr)
+                    dtRefundRows.Rows.Add(dr)
                 Next
 
-                ' Every replacement from here on reads the first Refund row of dtbillR, so the
-                ' data must hold at least one row with billtype 'Refund'. Without one, the first
-                ' such read throws, the catch logs it and no PDF is sent.
-                If dtbillR.Rows.Count > 0 Then
-                    For Each DrR As DataRow In dtbillR.Select()
+                ' Every replacement from here on reads the first Refund row of dtRefundRows, so
+                ' the data must hold at least one row with billtype 'Refund'. Without one, the
+                ' first such read throws, the catch logs it and no PDF is sent.
+                If dtRefundRows.Rows.Count > 0 Then
+                    For Each DrR As DataRow In dtRefundRows.Select()
                         ' Serial numbers start at 1 and follow the order of the Refund rows.
-                        rpc += 1
+                        slno += 1
 
 
                         htmlReport.AppendLine("<tr style='" + printformatitem.ItemRowStyle + "' >")
@@ -273,7 +272,7 @@ Partial Class Billing_PrintBill
                                 Select Case FieldName
 
                                     Case "Sl#"
-                                        htmlReport.AppendLine("<td style='" & printField.ItemStyle & printformatitem.ItemDefaultCellStyle & "'>" & rpc & "</td>")
+                                        htmlReport.AppendLine("<td style='" & printField.ItemStyle & printformatitem.ItemDefaultCellStyle & "'>" & slno & "</td>")
                                     Case "Description"
                                         htmlReport.AppendLine("<td style='" & printField.ItemStyle & printformatitem.ItemDefaultCellStyle & "'>" & DrR("PDC_DESC").Replace("<", "&lt;").Replace(">", "&gt;") & "</td>")
                                     Case "Qty"
@@ -321,14 +320,14 @@ Partial Class Billing_PrintBill
                         totalRefund += Convert.ToDouble(DrR("BMN_NETAMT").ToString())
                         CopayRefund += Convert.ToDouble(DrR("BDN_REFUNDAMT").ToString())
                         DeductibleAmtRefund += Convert.ToDouble(DrR("BMN_DISAMT").ToString())
-                        AmtRem += Convert.ToDouble(DrR("RefundTaxAmt").ToString())
+                        TaxRefund += Convert.ToDouble(DrR("RefundTaxAmt").ToString())
                         CessRefund += Convert.ToDouble(DrR("Cessamt").ToString())
                     Next
 
                     ' Master CGST and SGST values come from the first Refund row only and are not
                     ' summed across rows.
-                    CgstampastRefund = dtbillR.Rows(0)("CGSTAMTMAST").ToString()
-                    SgstampastRefund = dtbillR.Rows(0)("SGSTAMTMAST").ToString()
+                    CgstMastRefund = dtRefundRows.Rows(0)("CGSTAMTMAST").ToString()
+                    SgstMastRefund = dtRefundRows.Rows(0)("SGSTAMTMAST").ToString()
 
                 End If
 
@@ -338,7 +337,7 @@ Partial Class Billing_PrintBill
                 htmldata = htmldata.Replace("[Net Amount]", FormatNumber(totalRefund, Convert.ToInt32(decimalCount), TriState.UseDefault, TriState.UseDefault, TriState.UseDefault))
                 ' Gross is the master BMN_GROAMT of the first Refund row. Discount and net are
                 ' sums over the listed rows.
-                htmldata = htmldata.Replace("[gross]", FormatNumber(dtbillR.Rows(0)("BMN_GROAMT").ToString(), Convert.ToInt32(decimalCount), TriState.UseDefault, TriState.UseDefault, TriState.UseDefault))
+                htmldata = htmldata.Replace("[gross]", FormatNumber(dtRefundRows.Rows(0)("BMN_GROAMT").ToString(), Convert.ToInt32(decimalCount), TriState.UseDefault, TriState.UseDefault, TriState.UseDefault))
                 htmldata = htmldata.Replace("[discount]", FormatNumber(DeductibleAmtRefund, Convert.ToInt32(decimalCount), TriState.UseDefault, TriState.UseDefault, TriState.UseDefault))
                 htmldata = htmldata.Replace("[NetAmnt]", FormatNumber(totalRefund, Convert.ToInt32(decimalCount), TriState.UseDefault, TriState.UseDefault, TriState.UseDefault))
 
@@ -346,23 +345,23 @@ Partial Class Billing_PrintBill
                 ' print "0" and a blank label.
                 If (dtRefundBalncItem.Rows(0)("BMC_CACR").ToString() = "C") Then
 
-                    htmldata = htmldata.Replace("[payamt]", FormatNumber(dtbillR.Rows(0)("RPN_PTPAYABLE").ToString(), Convert.ToInt32(decimalCount), TriState.UseDefault, TriState.UseDefault, TriState.UseDefault))
+                    htmldata = htmldata.Replace("[payamt]", FormatNumber(dtRefundRows.Rows(0)("RPN_PTPAYABLE").ToString(), Convert.ToInt32(decimalCount), TriState.UseDefault, TriState.UseDefault, TriState.UseDefault))
                     htmldata = htmldata.Replace("[PaidAmount]", "Paid Amount")
 
                 Else
                     htmldata = htmldata.Replace("[PaidAmount]", "")
                     htmldata = htmldata.Replace("[payamt]", "0")
                 End If
-                htmldata = htmldata.Replace("[refund]", FormatNumber(dtbillR.Rows(0)("REFUNDAMT"), Convert.ToInt32(decimalCount), TriState.UseDefault, TriState.UseDefault, TriState.UseDefault))
+                htmldata = htmldata.Replace("[refund]", FormatNumber(dtRefundRows.Rows(0)("REFUNDAMT"), Convert.ToInt32(decimalCount), TriState.UseDefault, TriState.UseDefault, TriState.UseDefault))
 
                 ' Non-insured amount = refund − (co-payment + deductible). For example, 1000 −
                 ' (100 + 50) = 850. It is printed only for credit bills ("R").
-                Dim nonInsuredAmount As Double = Convert.ToDouble(dtbillR.Rows(0)("REFUNDAMT")) - (If(IsDBNull(dtbillR.Rows(0)("RPN_TOTCOPAYMENT")), 0, Convert.ToDouble(dtbillR.Rows(0)("RPN_TOTCOPAYMENT"))) + If(IsDBNull(dtbillR.Rows(0)("BMN_TOTDEDUCT")), 0, Convert.ToDouble(dtbillR.Rows(0)("BMN_TOTDEDUCT"))))
+                Dim nonInsuredAmount As Double = Convert.ToDouble(dtRefundRows.Rows(0)("REFUNDAMT")) - (If(IsDBNull(dtRefundRows.Rows(0)("RPN_TOTCOPAYMENT")), 0, Convert.ToDouble(dtRefundRows.Rows(0)("RPN_TOTCOPAYMENT"))) + If(IsDBNull(dtRefundRows.Rows(0)("BMN_TOTDEDUCT")), 0, Convert.ToDouble(dtRefundRows.Rows(0)("BMN_TOTDEDUCT"))))
                 htmldata = htmldata.Replace("[UserName]", Session("UserName").ToString())
-                htmldata = htmldata.Replace("[User]", dtbillR.Rows(0)("Usc_Name").ToString())
-                htmldata = htmldata.Replace("[RefundNo]", dtbillR.Rows(0)("BM_NO").ToString())
-                If Not IsDBNull(dtbillR.Rows(0)("refundDate")) Then
-                    Dim refundDatestr As String = _genFun.GetDateString(CType(dtbillR.Rows(0)("refundDate"), Date), "dd/MM/yyyy hh:mm:ss tt")
+                htmldata = htmldata.Replace("[User]", dtRefundRows.Rows(0)("Usc_Name").ToString())
+                htmldata = htmldata.Replace("[RefundNo]", dtRefundRows.Rows(0)("BM_NO").ToString())
+                If Not IsDBNull(dtRefundRows.Rows(0)("refundDate")) Then
+                    Dim refundDatestr As String = _genFun.GetDateString(CType(dtRefundRows.Rows(0)("refundDate"), Date), "dd/MM/yyyy hh:mm:ss tt")
                     htmldata = htmldata.Replace("[RefundDate]", refundDatestr)
                 Else
                     htmldata = htmldata.Replace("[RefundDate]", String.Empty)
@@ -372,7 +371,7 @@ Partial Class Billing_PrintBill
                 ' The footer total adds tax and cess to the summed net. The TotalAmt column adds
                 ' only tax. For example, net 300.00 + tax 36.00 + cess 6.00 gives 342.00 here,
                 ' while the row shows 336.00.
-                totalAmt = totalRefund + AmtRem + CessRefund
+                totalAmt = totalRefund + TaxRefund + CessRefund
                 htmldata = htmldata.Replace("[TotalAmount]", FormatNumber(totalAmt, Convert.ToInt32(decimalCount), TriState.UseDefault, TriState.UseDefault, TriState.UseDefault))
                 If (dtRefundBalncItem.Rows(0)("BMC_CACR").ToString() = "R") Then
 
@@ -383,12 +382,12 @@ Partial Class Billing_PrintBill
                 Dim coPayMt As Decimal = 0
                 Dim deductibleMt As Decimal = 0
                 ' A null co-payment or deductible counts as zero in the combined figure.
-                If Not IsDBNull(dtbillR.Rows(0)("RPN_TOTCOPAYMENT")) Then
+                If Not IsDBNull(dtRefundRows.Rows(0)("RPN_TOTCOPAYMENT")) Then
 
-                    coPayMt = dtbillR.Rows(0)("RPN_TOTCOPAYMENT")
+                    coPayMt = dtRefundRows.Rows(0)("RPN_TOTCOPAYMENT")
                 End If
-                If Not IsDBNull(dtbillR.Rows(0)("BMN_TOTDEDUCT")) Then
-                    deductibleMt = dtbillR.Rows(0)("BMN_TOTDEDUCT")
+                If Not IsDBNull(dtRefundRows.Rows(0)("BMN_TOTDEDUCT")) Then
+                    deductibleMt = dtRefundRows.Rows(0)("BMN_TOTDEDUCT")
                 End If
                 htmldata = htmldata.Replace("[CopDeduct]", FormatNumber(coPayMt + deductibleMt, Convert.ToInt32(decimalCount), TriState.UseDefault, TriState.UseDefault, TriState.UseDefault))
 
@@ -425,7 +424,7 @@ Partial Class Billing_PrintBill
                 htmldata = htmldata.Replace("[outlet]", Outletid)
                 htmldata = htmldata.Replace("[counter]", CountID)
                 Dim totalrefund2 As Double
-                totalrefund2 = IIf(IsDBNull(dtbillR.Rows(0)("REFUNDAMT")), 0, Convert.ToDouble(dtbillR.Rows(0)("REFUNDAMT")))
+                totalrefund2 = IIf(IsDBNull(dtRefundRows.Rows(0)("REFUNDAMT")), 0, Convert.ToDouble(dtRefundRows.Rows(0)("REFUNDAMT")))
                 ' "NIL" is printed for a zero or negative refund.
                 If totalrefund2 > 0.0 Then
                     Dim Refund_InWords As String = _genFun.NumberToWords(totalrefund2, Convert.ToInt32(decimalCount), CurCode, CoinNotation)
@@ -441,19 +440,19 @@ Partial Class Billing_PrintBill
                 ' BMC_CANCEL is "C". Any other code leaves the placeholder in the output.
                 Select Case dtRefundBalncItem.Rows(0)("BMC_CACR").ToString()
                     Case "O"
-                        htmldata = htmldata.Replace("[Billtype]", IIf([rem] = "", "", [rem] + " - ") & "OP CREDIT REFUND" & If(IsDBNull(dtbillR.Rows(0)("BMC_CANCEL")), "", If(dtbillR.Rows(0)("BMC_CANCEL") = "C", " (Cancelled)", "")))
+                        htmldata = htmldata.Replace("[Billtype]", IIf([rem] = "", "", [rem] + " - ") & "OP CREDIT REFUND" & If(IsDBNull(dtRefundRows.Rows(0)("BMC_CANCEL")), "", If(dtRefundRows.Rows(0)("BMC_CANCEL") = "C", " (Cancelled)", "")))
                     Case "C"
-                        htmldata = htmldata.Replace("[Billtype]", IIf([rem] = "", "", [rem] + " - ") & "CASH REFUND" & If(IsDBNull(dtbillR.Rows(0)("BMC_CANCEL")), "", If(dtbillR.Rows(0)("BMC_CANCEL") = "C", " (Cancelled)", "")))
+                        htmldata = htmldata.Replace("[Billtype]", IIf([rem] = "", "", [rem] + " - ") & "CASH REFUND" & If(IsDBNull(dtRefundRows.Rows(0)("BMC_CANCEL")), "", If(dtRefundRows.Rows(0)("BMC_CANCEL") = "C", " (Cancelled)", "")))
                     Case "R"
-                        htmldata = htmldata.Replace("[Billtype]", IIf([rem] = "", "", [rem] + " - ") & "CREDIT REFUND" & If(IsDBNull(dtbillR.Rows(0)("BMC_CANCEL")), "", If(dtbillR.Rows(0)("BMC_CANCEL") = "C", " (Cancelled)", "")))
+                        htmldata = htmldata.Replace("[Billtype]", IIf([rem] = "", "", [rem] + " - ") & "CREDIT REFUND" & If(IsDBNull(dtRefundRows.Rows(0)("BMC_CANCEL")), "", If(dtRefundRows.Rows(0)("BMC_CANCEL") = "C", " (Cancelled)", "")))
                     Case "M"
-                        htmldata = htmldata.Replace("[Billtype]", IIf([rem] = "", "", [rem] + " - ") & "COMPLIMENTARY REFUND" & If(IsDBNull(dtbillR.Rows(0)("BMC_CANCEL")), "", If(dtbillR.Rows(0)("BMC_CANCEL") = "C", " (Cancelled)", "")))
+                        htmldata = htmldata.Replace("[Billtype]", IIf([rem] = "", "", [rem] + " - ") & "COMPLIMENTARY REFUND" & If(IsDBNull(dtRefundRows.Rows(0)("BMC_CANCEL")), "", If(dtRefundRows.Rows(0)("BMC_CANCEL") = "C", " (Cancelled)", "")))
                     Case "I"
-                        htmldata = htmldata.Replace("[Billtype]", IIf([rem] = "", "", [rem] + " - ") & "IP CREDIT REFUND" & If(IsDBNull(dtbillR.Rows(0)("BMC_CANCEL")), "", If(dtbillR.Rows(0)("BMC_CANCEL") = "C", " (Cancelled)", "")))
+                        htmldata = htmldata.Replace("[Billtype]", IIf([rem] = "", "", [rem] + " - ") & "IP CREDIT REFUND" & If(IsDBNull(dtRefundRows.Rows(0)("BMC_CANCEL")), "", If(dtRefundRows.Rows(0)("BMC_CANCEL") = "C", " (Cancelled)", "")))
 
                 End Select
                 Dim ClaimedAmount As Double
-                ClaimedAmount = If(IsDBNull(dtbillR.Rows(0)("bmn_credit")), 0, Convert.ToDouble(dtbillR.Rows(0)("bmn_credit")))
+                ClaimedAmount = If(IsDBNull(dtRefundRows.Rows(0)("bmn_credit")), 0, Convert.ToDouble(dtRefundRows.Rows(0)("bmn_credit")))
                 ' The claimed amount in words and figures appears only when bmn_credit is
                 ' positive. Otherwise the words are blank and the figure is "0".
                 If ClaimedAmount > 0.0 Then
@@ -468,13 +467,13 @@ Partial Class Billing_PrintBill
                 htmldata = htmldata.Replace("[MhCode]", Session("HoCode").ToString())
 
 
-                If vatVatEnabled.Trim() = "Y" Then
+                If vatEnabled.Trim() = "Y" Then
                     htmldata = htmldata.Replace("[CgstHead]", "CGST Total")
                     htmldata = htmldata.Replace("[SgstHead]", "SGST Total")
 
-                    htmldata = htmldata.Replace("[CgstMast]", FormatNumber(CgstampastRefund, Convert.ToInt32(decimalCount), TriState.UseDefault, TriState.UseDefault, TriState.False))
+                    htmldata = htmldata.Replace("[CgstMast]", FormatNumber(CgstMastRefund, Convert.ToInt32(decimalCount), TriState.UseDefault, TriState.UseDefault, TriState.False))
 
-                    htmldata = htmldata.Replace("[SgstMast]", FormatNumber(SgstampastRefund, Convert.ToInt32(decimalCount), TriState.UseDefault, TriState.UseDefault, TriState.False))
+                    htmldata = htmldata.Replace("[SgstMast]", FormatNumber(SgstMastRefund, Convert.ToInt32(decimalCount), TriState.UseDefault, TriState.UseDefault, TriState.False))
                 Else
                     htmldata = htmldata.Replace("[CgstHead]", "")
                     htmldata = htmldata.Replace("[SgstHead]", "")
@@ -483,7 +482,7 @@ Partial Class Billing_PrintBill
                     htmldata = htmldata.Replace("[SgstMast]", "0")
                 End If
 
-                If vatVatEnabled.Trim() = "N" Then
+                If vatEnabled.Trim() = "N" Then
                     htmldata = htmldata.Replace("[TaxHead]", "")
                     htmldata = htmldata.Replace("[Tax]", "0")
                     htmldata = htmldata.Replace("[CessHead]", "")
@@ -491,13 +490,13 @@ Partial Class Billing_PrintBill
 
                 Else
                     htmldata = htmldata.Replace("[TaxHead]", "Tax")
-                    htmldata = htmldata.Replace("[Tax]", FormatNumber(AmtRem, Convert.ToInt32(decimalCount), TriState.UseDefault, TriState.UseDefault, TriState.UseDefault))
+                    htmldata = htmldata.Replace("[Tax]", FormatNumber(TaxRefund, Convert.ToInt32(decimalCount), TriState.UseDefault, TriState.UseDefault, TriState.UseDefault))
                     htmldata = htmldata.Replace("[CessHead]", "Cess")
                     htmldata = htmldata.Replace("[Cess]", FormatNumber(CessRefund, Convert.ToInt32(decimalCount), TriState.UseDefault, TriState.UseDefault, TriState.UseDefault))
 
                 End If
-                If Not IsDBNull(dtbillR.Rows(0)("RFC_REMARKS")) Then
-                    htmldata = htmldata.Replace("[Remarks]", "Remarks:" + StrConv(dtbillR.Rows(0)("RFC_REMARKS").ToString(), VbStrConv.ProperCase))
+                If Not IsDBNull(dtRefundRows.Rows(0)("RFC_REMARKS")) Then
+                    htmldata = htmldata.Replace("[Remarks]", "Remarks:" + StrConv(dtRefundRows.Rows(0)("RFC_REMARKS").ToString(), VbStrConv.ProperCase))
                 Else
                     htmldata = htmldata.Replace("[Remarks]", String.Empty)
                 End If

@@ -122,25 +122,25 @@ Partial Class Billing_PrintBill
 
                 Dim dsRights As New DataTable
                 Dim objmenu As New MenuBLL
-                Dim DuplicatePrint As Boolean = False
-                ' DuplicatePrint becomes True when the user's BL/S menu rights include
+                Dim blAllowOriginalBillPrint As Boolean = False
+                ' blAllowOriginalBillPrint becomes True when the user's BL/S menu rights include
                 ' ALLOW_ORIGINAL_BILL_PRINT. Those users never get the "Duplicate Bill" mark.
                 dsRights = objmenu.GetUserMenuData(Session("HoCode"), Session("UserCode"), Session("UserName"), "BL", "S", "")
                 If dsRights.Rows.Count > 0 Then
                     For I = 0 To dsRights.Rows.Count - 1
                         If dsRights.Rows(I).Item("CMENU_UNIQUEID").ToString() = "ALLOW_ORIGINAL_BILL_PRINT" Then
-                            DuplicatePrint = True
+                            blAllowOriginalBillPrint = True
                         End If
                     Next
                 End If
-                Dim val As Integer
-                val = BillBLL.GetPrintCount(billslno)
+                Dim printCount As Integer
+                printCount = BillBLL.GetPrintCount(billslno)
                 Dim Reprint As String = ""
                 ' The count here is the value stored before this print. A count of 0 or 1 prints
                 ' without the mark, and 2 or more prints "Duplicate Bill" unless the user holds
                 ' the right above.
-                If val > 1 Then
-                    If DuplicatePrint = False Then
+                If printCount > 1 Then
+                    If blAllowOriginalBillPrint = False Then
                         fileData = fileData.Replace("[DuplicateBill]", "Duplicate Bill")
                     Else
                         fileData = fileData.Replace("[DuplicateBill]", "")
@@ -414,8 +414,8 @@ Partial Class Billing_PrintBill
 
                 ' The count is read again just before it is written. The duplicate decision above
                 ' used the earlier read, so this print's increment only affects later prints.
-                val = billObj.GetPrintCount(billslno)
-                billObj.UpdateBillForPrint(billslno, val + 1)
+                printCount = billObj.GetPrintCount(billslno)
+                billObj.UpdateBillForPrint(billslno, printCount + 1)
 
 
 
