@@ -170,7 +170,7 @@ Partial Class Billing_PrintBill
         If strDecPart.Trim.Length > 0 Then
             ' The leading currency name is stripped from the recursive result so it appears only
             ' once. Trimming first makes the removed length line up with the start of the text.
-            decWords = strDecPart.Trim.ToString.Remove(0, dtCurrancy.Rows(0).Item("CURRANCY").ToString.Length)
+            decWords = strDecPart.Trim.Remove(0, dtCurrancy.Rows(0).Item("CURRANCY").ToString.Length)
             ' "Only" is appended only when there is a coin part. The whole-only branch below ends
             ' without it.
             strNumber = dtCurrancy.Rows(0).Item("CURRANCY") & " " & objString.ToString() & "  " & " and " & decWords & " " & dtCurrancy.Rows(0).Item("COINNOTATION") & " Only"

@@ -105,10 +105,10 @@ Partial Public Class Billing_PrintBill
                     Dim th As HtmlTextWriter = New HtmlTextWriter(tw)
                     StrRow.AppendLine("<table class='TableData' style='width:100%;'>")
                     StrRow.AppendLine("<tr    style=' height: 23px;'>")
-                    StrRow.AppendLine("<th class='TableHead' align='left' style='width:7px;'>" + "" & "Sl#" & "" + "</th>")
-                    StrRow.AppendLine("<th class='TableHead' align='left' >" + "" & "Description" & "" + "</th>")
-                    StrRow.AppendLine("<th class='TableHead' align='center' >" + "" & "Quantity" & "" + "</th>")
-                    StrRow.AppendLine("<th class='TableHead' align='left' >" + "" & "Remarks" & "" + "</th>")
+                    StrRow.AppendLine("<th class='TableHead' align='left' style='width:7px;'>Sl#</th>")
+                    StrRow.AppendLine("<th class='TableHead' align='left' >Description</th>")
+                    StrRow.AppendLine("<th class='TableHead' align='center' >Quantity</th>")
+                    StrRow.AppendLine("<th class='TableHead' align='left' >Remarks</th>")
                     StrRow.AppendLine("</tr>")
 
                     ' i counts every row, shown or not, so the serial number follows the row's
@@ -163,7 +163,7 @@ Partial Public Class Billing_PrintBill
                 StrRow.Clear()
                 ' InnerHtml is not encoded. Only the values inserted above were HTML-encoded,
                 ' while the template and table tags are rendered as markup.
-                PrintAreaDiv.InnerHtml = ConsultationOrdersHTML.ToString()
+                PrintAreaDiv.InnerHtml = ConsultationOrdersHTML
             End If
         Catch ex As Exception
             ' Exceptions are logged and not rethrown. The print area keeps whatever it held

@@ -428,7 +428,7 @@ Partial Class Billing_PrintBill
                 ' "NIL" is printed for a zero or negative refund.
                 If totalrefund2 > 0.0 Then
                     Dim Refund_InWords As String = _genFun.NumberToWords(totalrefund2, Convert.ToInt32(decimalCount), CurCode, CoinNotation)
-                    htmldata = htmldata.Replace("[PtPayableInWords]", Refund_InWords.ToString + "")
+                    htmldata = htmldata.Replace("[PtPayableInWords]", Refund_InWords)
                 Else
                     htmldata = htmldata.Replace("[PtPayableInWords]", "NIL")
                 End If
@@ -457,8 +457,8 @@ Partial Class Billing_PrintBill
                 ' positive. Otherwise the words are blank and the figure is "0".
                 If ClaimedAmount > 0.0 Then
                     Dim ClaimedAmount_InWords As String = _genFun.NumberToWords(ClaimedAmount, Convert.ToInt32(decimalCount), CurCode, CoinNotation)
-                    htmldata = htmldata.Replace("[ClaimedAmountInWords]", ClaimedAmount_InWords.ToString + " ")
-                    htmldata = htmldata.Replace("[ClaimedAmount]", FormatNumber(ClaimedAmount, Convert.ToInt32(decimalCount), TriState.UseDefault, TriState.UseDefault, TriState.UseDefault).ToString())
+                    htmldata = htmldata.Replace("[ClaimedAmountInWords]", ClaimedAmount_InWords + " ")
+                    htmldata = htmldata.Replace("[ClaimedAmount]", FormatNumber(ClaimedAmount, Convert.ToInt32(decimalCount), TriState.UseDefault, TriState.UseDefault, TriState.UseDefault))
                 Else
                     htmldata = htmldata.Replace("[ClaimedAmountInWords]", "")
                     htmldata = htmldata.Replace("[ClaimedAmount]", "0")

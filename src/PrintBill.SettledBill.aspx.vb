@@ -388,7 +388,7 @@ Partial Class Billing_PrintBill
                 ' The amount in words is always the patient payable amount, whatever the bill
                 ' mode.
                 Dim Words As String = NumberToWords(dtpatient.Rows(0).Item("RPN_PTPAYABLE").ToString())
-                fileData = fileData.Replace("[rupees]", Words.ToString())
+                fileData = fileData.Replace("[rupees]", Words)
                 Dim objSS As New PharmacyStoreBLL
                 Dim dtcurrency As New DataTable
                 dtcurrency = objSS.GetCurrency()
@@ -402,7 +402,7 @@ Partial Class Billing_PrintBill
                 ' The claim amount in words appears only when the credit amount is above 0.
                 If Convert.ToDecimal(dtpatient.Rows(0).Item("BMN_CREDIT")) > 0 Then
                     Dim Wordsc As String = NumberToWords(dtpatient.Rows(0).Item("BMN_CREDIT").ToString())
-                    fileData = fileData.Replace("[Crupees]", Wordsc.ToString())
+                    fileData = fileData.Replace("[Crupees]", Wordsc)
                 Else
                     fileData = fileData.Replace("[Crupees]", "")
                 End If

@@ -562,7 +562,7 @@ Partial Class Billing_PrintBill
                 ' Amount in words is built from the same total as [Total]. The result
                 ' is inserted without HTML encoding.
                 Dim strRupee As String = NumberToWords(IIf(Convert.ToDecimal(dtinfo.Compute("SUM(totamt)", "").ToString()) <> 0, Convert.ToDecimal(dtinfo.Compute("SUM(totamt)", "").ToString()), 0))
-                strHTML = strHTML.Replace("[rupees]", strRupee.ToString())
+                strHTML = strHTML.Replace("[rupees]", strRupee)
                 strHTML = strHTML.Replace("[Type]", Server.HtmlEncode(strPaymentType))
                 ' The finished voucher replaces the whole content of PrintAreaDiv.
                 PrintAreaDiv.InnerHtml = strHTML

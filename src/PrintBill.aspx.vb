@@ -481,7 +481,7 @@ Partial Class Billing_PrintBill
                     strQty = dr("Units").ToString()
                     Dim netamtCal As Decimal = 0
 
-                    strUnitPrice = (FormatNumber(Convert.ToDouble(dr("Rate")), decimalCount)).ToString
+                    strUnitPrice = FormatNumber(Convert.ToDouble(dr("Rate")), decimalCount)
                     disc = dr("Disc").ToString()
                     discount = dr("DiscAmt").ToString()
                     ' cgst holds the row's whole tax amount (taxamt), not a split. The two tax
@@ -629,7 +629,7 @@ Partial Class Billing_PrintBill
 
                     ' Quantities always show two decimals, independent of decimalCount. The refund
                     ' division above can leave fractions such as 1.5 units.
-                    strQty = FormatNumber(CDec(strQty), 2).ToString()
+                    strQty = FormatNumber(CDec(strQty), 2)
                     ' Refund figures are reset for every row and stay 0 on a normal print, so
                     ' these subtractions only change anything when RefundNewBillPrint is set.
                     ' discount, cgst and cess are strings converted implicitly under Option Strict
@@ -667,8 +667,8 @@ Partial Class Billing_PrintBill
 
                     ' cgstTot and cess are rounded to decimalCount before they are added to
                     ' TotalTax and totcess, so those totals are sums of rounded per-row values.
-                    cgstTot = FormatNumber(cgst, decimalCount).ToString()
-                    cess = FormatNumber(cess, decimalCount).ToString()
+                    cgstTot = FormatNumber(cgst, decimalCount)
+                    cess = FormatNumber(cess, decimalCount)
 
                     Dim TempGross As Decimal = Convert.ToDecimal(gross) + grosstot
 
@@ -1250,7 +1250,7 @@ Partial Class Billing_PrintBill
                 If (ClaimAmt > 0) Then
 
                     Dim Cwords As String = _genFun.NumberToWords(ClaimAmt, decimalCount, strCurrancy, strCoinNotation)
-                    content = content.Replace("[Crupees]", Cwords.ToString() & " ")
+                    content = content.Replace("[Crupees]", Cwords & " ")
                     content = content.Replace("[claimedamount]", FormatNumber(ClaimAmt, decimalCount) & " ")
                 Else
 
@@ -1307,7 +1307,7 @@ Partial Class Billing_PrintBill
                     End If
                     If gstin.Trim.Length > 0 Then
                         content = content.Replace("[lblcusvatregno]", "Customer VAT Registration Number")
-                        content = content.Replace("[cusvatregno]", gstin.ToString())
+                        content = content.Replace("[cusvatregno]", gstin)
                     Else
                         content = content.Replace("[lblcusvatregno]", "")
                         content = content.Replace("[cusvatregno]", "")
