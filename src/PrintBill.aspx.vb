@@ -534,9 +534,7 @@ Partial Class Billing_PrintBill
                                 Noninsurance_Discount_amt = (Refundgross * Convert.ToDecimal(Other_ProcName)) / 100
 
                             End If
-                            Dim RefundPayableafterBaseon As Decimal = Nothing
-                            RefundPayableafterBaseon = "0"
-                            RefundPayableafterBaseon = Refundgross - Noninsurance_Discount_amt
+                            Dim RefundPayableafterBaseon As Decimal = Refundgross - Noninsurance_Discount_amt
 
                             ' Co is applied to the gross less that non-insurance share for N and
                             ' D, and to the full gross otherwise. For D the discount is also
@@ -544,10 +542,10 @@ Partial Class Billing_PrintBill
                             ' 20% of that is 108, and Disc 10 on 600 - (108 + 60) = 432 gives
                             ' 43.2.
                             If dr("BMC_COPERBASEDON") = "N" Then
-                                netamtbaseond = (Convert.ToDecimal(RefundPayableafterBaseon) * Convert.ToDecimal(otherSchemeDescp)) / 100
+                                netamtbaseond = (RefundPayableafterBaseon * Convert.ToDecimal(otherSchemeDescp)) / 100
                             ElseIf dr("BMC_COPERBASEDON") = "D" Then
                                 discountamt = "0"
-                                netamtbaseond = (Convert.ToDecimal(RefundPayableafterBaseon) * Convert.ToDecimal(otherSchemeDescp)) / 100
+                                netamtbaseond = (RefundPayableafterBaseon * Convert.ToDecimal(otherSchemeDescp)) / 100
                                 discountamt = ((((Convert.ToDecimal(dr("Rate")) * Convert.ToDecimal(strQty)) - (netamtbaseond + Noninsurance_Discount_amt)) * Convert.ToDecimal(disc)) / 100)
                             Else
                                 netamtbaseond = ((Convert.ToDecimal(dr("Rate")) * Convert.ToDecimal(strQty)) * Convert.ToDecimal(otherSchemeDescp)) / 100
@@ -1452,8 +1450,6 @@ Partial Class Billing_PrintBill
                 Response.ContentType = "application/pdf"
                 Response.AddHeader("content-disposition", "inline;filename=" & strPDFFileName)
                 Response.Write(objpdfgen.GeneratePdfDocument(True))
-
-                Dim strError As String = objpdfgen.ErrorString
 
                 ' On a PDF error the message and the whole filled HTML, including the patient's
                 ' details, are both written to the log file.
